@@ -165,7 +165,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Shared Sub DisplayObject(device As PortableDevice, portableDeviceObject As PortableDeviceObject)
+    Sub DisplayObject(device As PortableDevice, portableDeviceObject As PortableDeviceObject)
 
         If TypeOf portableDeviceObject Is PortableDeviceFolder Then
 
@@ -174,7 +174,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Shared Sub DisplayFolderContents(device As PortableDevice, folder As PortableDeviceFolder)
+    Sub DisplayFolderContents(device As PortableDevice, folder As PortableDeviceFolder)
 
         Dim foundOldDB As Boolean = False
 

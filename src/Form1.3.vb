@@ -16,10 +16,12 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub convertDB(strfilename As String)
         Console.WriteLine("convertDB strfilename: " + strfilename)
+        ' SQLite and the image files take the path as it is, so it is written with this system's separator.
+        strfilename = strfilename.Replace("\"c, Path.DirectorySeparatorChar)
 
-        ' Keeps the trailing backslash: "C:\data\results_3.db" gives "C:\data\". Every output path
+        ' Keeps the trailing separator: "C:\data\results_3.db" gives "C:\data\". Every output path
         ' is built by appending to it.
-        Dim dirpath As String = strfilename.Substring(0, strfilename.LastIndexOf("\"c) + 1)
+        Dim dirpath As String = strfilename.Substring(0, strfilename.LastIndexOf(Path.DirectorySeparatorChar) + 1)
         Console.WriteLine("convertDB dirpath: " + dirpath)
 
         'find subsequent database files and add to list
@@ -28,7 +30,7 @@ Partial Public Class Form1
         Console.WriteLine("resultDBlist added initial: " + strfilename)
 
         Dim currentInc As Integer = -1
-        Dim prettyFileName As String = strfilename.Substring(strfilename.LastIndexOf("\"c) + 1)
+        Dim prettyFileName As String = strfilename.Substring(strfilename.LastIndexOf(Path.DirectorySeparatorChar) + 1)
         Try
             ' Strips the prefix and extension and keeps the part before any further underscore:
             ' "results_3_b.db" gives "3".
@@ -119,7 +121,7 @@ Partial Public Class Form1
 
 
         Dim destFilePath As String = dirpath + "results.html"
-        Dim destFileImagesPath As String = dirpath + "images\"
+        Dim destFileImagesPath As String = dirpath + "images" + Path.DirectorySeparatorChar
         System.IO.Directory.CreateDirectory(dirpath)
         System.IO.Directory.CreateDirectory(destFileImagesPath)
 
@@ -173,7 +175,7 @@ Partial Public Class Form1
             ' The peel-ply image folder is created only when some file has Present or Absent rows.
             If peelPlyRows > 0 Then
                 Console.WriteLine("had peel ply absent or present results, making directory")
-                peelPlyImagesPath = dirpath + "images_peelply\"
+                peelPlyImagesPath = dirpath + "images_peelply" + Path.DirectorySeparatorChar
                 System.IO.Directory.CreateDirectory(peelPlyImagesPath)
                 Using SQLcommand As SQLiteCommand = SQLconnect.CreateCommand
                     SQLcommand.CommandText = "SELECT COUNT(*) FROM table1 where peelPlyMode = 'Raw' "
@@ -381,6 +383,7 @@ Partial Public Class Form1
         Catch ex As Exception
             Console.WriteLine("exception reading Dynes count, hadDyneResult = False")
             hadDyneResult = False
+            SQLconnect.Close()
         End Try
 
 
@@ -514,7 +517,7 @@ Partial Public Class Form1
                 Progress.Label1.Refresh()
                 Dim destinationStrShort As String
 
-                destinationStrShort = strfilename.Substring(0, strfilename.LastIndexOf("\"c) + 1)
+                destinationStrShort = strfilename.Substring(0, strfilename.LastIndexOf(Path.DirectorySeparatorChar) + 1)
 
                 Progress.destinationLabel.Text = "Destination: " + destinationStrShort
                 Progress.destinationLabel.Refresh()

@@ -1,5 +1,5 @@
 ' Stand-in for the Windows Portable Devices (MTP) classes that Form1 calls; the real ones are
-' Windows COM. The instrument is the folder device/ beside the program, and no such folder means
+' Windows COM. The instrument is the folder device/ beside the running program, and no such folder means
 ' no instrument. Its contents hold one storage folder whose files are device/storage/sdcard0.
 
 Public Class PortableDeviceCollection
@@ -7,7 +7,8 @@ Public Class PortableDeviceCollection
 
     Public Sub Refresh()
         Clear()
-        Dim root As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "device")
+        Dim programFolder As String = Path.GetDirectoryName(Path.GetFullPath(Environment.GetCommandLineArgs()(0)))
+        Dim root As String = Path.Combine(programFolder, "device")
         If Directory.Exists(root) Then Add(New PortableDevice(root))
     End Sub
 End Class

@@ -1,5 +1,5 @@
 ' Stand-in for the SharpAdbClient library, which NuGet does not serve: the members Form4 calls,
-' done by running the adb program in the adb folder beside the executable.
+' done by running the adb program in the adb folder beside the running program.
 
 Public Class DeviceData
     Public Property Serial As String
@@ -34,7 +34,8 @@ Public Class AdbClient
     End Function
 
     Private Shared Function RunAdb(arguments As String) As Byte()
-        Dim startInfo As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "adb", "adb.exe"), arguments)
+        Dim programFolder As String = Path.GetDirectoryName(Path.GetFullPath(Environment.GetCommandLineArgs()(0)))
+        Dim startInfo As New ProcessStartInfo(Path.Combine(programFolder, "adb", "adb.exe"), arguments)
         startInfo.UseShellExecute = False
         startInfo.RedirectStandardOutput = True
         Using adb As Process = Process.Start(startInfo), output As New MemoryStream

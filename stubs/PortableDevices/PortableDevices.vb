@@ -40,7 +40,7 @@ Public Class PortableDevice
             For Each child As String In Directory.GetDirectories(folderPath)
                 folder.Files.Add(ReadFolder(child, Path.GetFileName(child)))
             Next
-            For Each child As String In Directory.GetFiles(folderPath)
+            For Each child As String In Directory.GetFiles(folderPath).OrderBy(Function(file) file, StringComparer.Ordinal)
                 folder.Files.Add(New PortableDeviceFile(child))
             Next
         End If

@@ -1,0 +1,107 @@
+Public Class MtpTests
+    Private Shared Function Pulled(target As String) As String()
+        Return Directory.GetFiles(Directory.GetDirectories(target, "export_*").Single()).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub PullResultsCopiesResultsDbWithItsFullSize()
+        Dim target = NewFolder()
+        Using program As New ProgramFolder(), answers As New DialogAnswers(target)
+            IO.File.WriteAllBytes(Path.Combine(program.Storage, "results.db"), New Byte(250000) {})
+
+            Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+            Assert.Equal({"results.db"}, Pulled(target))
+            Assert.Equal(250001, New FileInfo(Directory.GetFiles(target, "results.db", SearchOption.AllDirectories).Single()).Length)
+            Assert.True(IO.File.Exists(Path.Combine(program.Storage, "results.db")))
+            Assert.Empty(answers.Messages)
+        End Using
+    End Sub
+
+    ' results_N.db files are taken instead of results.db, all of them.
+    <Fact>
+    Public Sub PullResultsCopiesEveryNumberedDatabase()
+        Dim target = NewFolder()
+        Using program As New ProgramFolder(), answers As New DialogAnswers(target)
+            For Each name In {"results.db", "results_1.db", "results_2.db"}
+                IO.File.WriteAllText(Path.Combine(program.Storage, name), name)
+            Next
+
+            Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+            Assert.Equal({"results_1.db", "results_2.db"}, Pulled(target))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeleteOptionRemovesResultsDbAfterItsPull()
+        Dim target = NewFolder()
+        Using program As New ProgramFolder(), answers As New DialogAnswers(target)
+            IO.File.WriteAllText(Path.Combine(program.Storage, "results.db"), "results")
+            Dim form As New SurfaceLab.Form1()
+            form.DToolStripMenuItem.Checked = True
+
+            Click(form, "MTPPullButton_Click")
+
+            Assert.Equal({"results.db"}, Pulled(target))
+            Assert.False(IO.File.Exists(Path.Combine(program.Storage, "results.db")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelledFolderDialogPullsNothing()
+        Using program As New ProgramFolder(), answers As New DialogAnswers(CType(Nothing, String))
+            IO.File.WriteAllText(Path.Combine(program.Storage, "results.db"), "results")
+
+            Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+            Assert.Empty(Directory.GetDirectories(program.Folder, "export_*"))
+            Assert.Empty(answers.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InstrumentWithoutResultsSaysSo()
+        Using program As New ProgramFolder(), answers As New DialogAnswers()
+            Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+            Assert.StartsWith("Can't find results database", answers.Messages.Single())
+        End Using
+    End Sub
+
+    ' One results.db, and results_N.db files that convert as one chain.
+    <Fact>
+    Public Sub PullAndConvertConvertsThePulledDatabase()
+        For Each names In {({"results.db"}), ({"results_1.db", "results_2.db"})}
+            Dim target = NewFolder()
+            Using program As New ProgramFolder(), answers As New DialogAnswers(target)
+                For Each name In names
+                    ResultsDb.Create(Path.Combine(program.Storage, name), {}, Row(), Row())
+                Next
+
+                Click(New SurfaceLab.Form1(), "PullAndConvertButton_Click")
+
+                Dim html = Path.Combine(Directory.GetDirectories(target, "export_*").Single(), "results.html")
+                Pump(Function() IO.File.Exists(html) AndAlso IO.File.ReadAllText(html).Contains("</html>"))
+                Assert.Equal(1 + 2 * names.Length, IO.File.ReadAllLines(Path.Combine(Path.GetDirectoryName(html), "results.csv")).Length)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OpenOutputShowsTheProgramsFolder()
+        Dim bin = NewFolder()
+        Dim opened = Path.Combine(bin, "opened")
+        IO.File.WriteAllText(Path.Combine(bin, "explorer.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & opened & "'" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(bin, "explorer.exe") & """").WaitForExit()
+        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", bin & Path.PathSeparator & searchPath)
+        Try
+            Click(New SurfaceLab.Form1(), "OpenOutputButton_Click")
+            Pump(Function() IO.File.Exists(opened), 10)
+            Assert.Equal(Application.StartupPath, IO.File.ReadAllText(opened).Trim())
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+    End Sub
+End Class

@@ -8,22 +8,26 @@ Module Program
         listener.Start()
         Do
             Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
-                Dim reader As New StreamReader(stream)
-                Dim requestLine As String = reader.ReadLine()
-                While Not String.IsNullOrEmpty(reader.ReadLine())
-                End While
-                Dim target As String = If(requestLine, "").Split(" "c).ElementAtOrDefault(1)
-                Dim name As String = Path.GetFileName(If(target, ""))
-                Dim file As String = Path.Combine(folder, name)
-                Dim body As Byte() = If(name.EndsWith(".apk") AndAlso IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
-                Dim status As String = If(body Is Nothing, "404 Not Found", "200 OK")
-                If body Is Nothing Then body = Text.Encoding.ASCII.GetBytes("not found")
-                Dim head As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf &
-                    "Content-Type: application/octet-stream" & vbCrLf &
-                    "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
-                stream.Write(head, 0, head.Length)
-                stream.Write(body, 0, body.Length)
-                Console.WriteLine(status & ": " & target)
+                Try
+                    Dim reader As New StreamReader(stream)
+                    Dim requestLine As String = reader.ReadLine()
+                    While Not String.IsNullOrEmpty(reader.ReadLine())
+                    End While
+                    Dim target As String = If(requestLine, "").Split(" "c).ElementAtOrDefault(1)
+                    Dim name As String = Path.GetFileName(If(target, ""))
+                    Dim file As String = Path.Combine(folder, name)
+                    Dim body As Byte() = If(name.EndsWith(".apk") AndAlso IO.File.Exists(file), IO.File.ReadAllBytes(file), Nothing)
+                    Dim status As String = If(body Is Nothing, "404 Not Found", "200 OK")
+                    If body Is Nothing Then body = Text.Encoding.ASCII.GetBytes("not found")
+                    Dim head As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf &
+                        "Content-Type: application/octet-stream" & vbCrLf &
+                        "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                    stream.Write(head, 0, head.Length)
+                    stream.Write(body, 0, body.Length)
+                    Console.WriteLine(status & ": " & target)
+                Catch ex As IOException
+                    Console.WriteLine("client went away: " & ex.Message)
+                End Try
             End Using
         Loop
     End Sub

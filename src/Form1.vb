@@ -435,6 +435,8 @@ Partial Public Class Form1
 
     Public Function DownloadFile(ByVal _URL As String, _SaveAs As String) As Boolean
         Progress.Show()
+        ' The progress window is shared with the pulls and conversions, which set their own maximum.
+        Progress.ProgressBar1.Maximum = 100
 
         RemoveHandler WC.DownloadFileCompleted, AddressOf Me.DownloadDataCallback
         AddHandler WC.DownloadFileCompleted, AddressOf Me.DownloadDataCallback

@@ -38,7 +38,9 @@ Module Program
                 Return 0
             Case "shell"
                 If args.Length = 3 AndAlso args(1) = "ls" Then Return List(args(2))
-                File.AppendAllText(OnDevice("shell.log"), String.Join(" ", args.Skip(1)) & Environment.NewLine)
+                Using LockShellLog()
+                    File.AppendAllText(OnDevice("shell.log"), String.Join(" ", args.Skip(1)) & Environment.NewLine)
+                End Using
                 Return 0
         End Select
         Return Fail("adb: unknown command " & args(0))
@@ -54,6 +56,19 @@ Module Program
             Console.WriteLine(folder & "/" & Path.GetFileName(match))
         Next
         Return 0
+    End Function
+
+    ' Several adb processes may append to shell.log at once (the viewer's taps and keys): a lock
+    ' file, made only if it does not exist yet, lets one at a time in.
+    Private Function LockShellLog() As FileStream
+        For attempt As Integer = 1 To 500
+            Try
+                Return New FileStream(OnDevice("shell.log.lock"), FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)
+            Catch ex As IOException
+                Threading.Thread.Sleep(10)
+            End Try
+        Next
+        Throw New IOException("shell.log stays locked")
     End Function
 
     Private Function Copy(source As String, destination As String) As Integer

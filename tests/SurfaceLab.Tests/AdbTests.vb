@@ -33,6 +33,7 @@ Public Class AdbTests
             Click(New SurfaceLab.Form1(), "UpdateSAButton_Click")
 
             Assert.Equal("package", IO.File.ReadAllText(Path.Combine(program.Device, "data", "app", "temp.apk")))
+            Pump(Function() program.ShellLog() <> "", 10)
             Assert.Contains("am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main", program.ShellLog())
             Assert.Equal({"Update complete."}, answers.Messages)
             Assert.True(IO.File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".android", "adbkey.pub")))

@@ -5,7 +5,8 @@ Imports System.Reflection
 ''' <summary>
 ''' Under the test host the program's folder (Application.StartupPath) is the host's own. A job
 ''' test lays there what the program has beside SurfaceLab.exe: the adb and installer stand-ins,
-''' and the instrument's device/ folder when one is connected. Dispose removes all it added.
+''' and the instrument's device/ folder when one is connected, in place of any an aborted run left.
+''' Dispose removes all it added.
 ''' </summary>
 Class ProgramFolder
     Implements IDisposable
@@ -15,6 +16,9 @@ Class ProgramFolder
     Private ReadOnly before As String()
 
     Sub New(Optional connected As Boolean = True)
+        For Each leftover In {"adb", "advanced mode install", "device"}.Select(Function(name) Path.Combine(Folder, name)).Where(AddressOf Directory.Exists)
+            Directory.Delete(leftover, True)
+        Next
         before = Directory.GetFileSystemEntries(Folder)
         For Each name In {"adb", "advanced mode install"}
             Directory.CreateDirectory(Path.Combine(Folder, name))
@@ -46,6 +50,7 @@ Class DialogAnswers
     Implements IDisposable
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly replies As Queue(Of String)
+    Private ReadOnly answered As New HashSet(Of Form)
     Private ReadOnly timer As New Timer With {.Interval = 50}
 
     Sub New(ParamArray replies As String())
@@ -55,7 +60,8 @@ Class DialogAnswers
     End Sub
 
     Private Sub Answer(sender As Object, e As EventArgs)
-        For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
+        For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).Except(answered).ToList()
+            answered.Add(dialog)
             Dim message = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If message IsNot Nothing Then
                 Messages.Add(message.GetValue(dialog))

@@ -84,7 +84,7 @@ Public Class HelpAndDownloadTests
             Click(New SurfaceLab.Form1(), "InstallDriverToolStripMenuItem_Click")
 
             Dim log = Path.Combine(program.Folder, "advanced mode install", "installer.log")
-            Pump(Function() IO.File.Exists(log), 10)
+            Pump(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf), 10)
             Assert.Equal("AdbDriverInstaller.exe ran with arguments: shell am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main", IO.File.ReadAllText(log).Trim())
             Assert.StartsWith("Driver installer will now launch", answers.Messages.Single())
         End Using
@@ -96,7 +96,7 @@ Public Class HelpAndDownloadTests
             Click(New SurfaceLab.Form1(), "InstalldbViewerToolStripMenuItem_Click")
 
             Dim log = Path.Combine(program.Folder, "advanced mode install", "installer.log")
-            Pump(Function() IO.File.Exists(log), 10)
+            Pump(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf), 10)
             Assert.Equal("SQLiteExpertPersSetup.exe ran with arguments:", IO.File.ReadAllText(log).Trim())
         End Using
     End Sub

@@ -100,6 +100,35 @@ Class DialogAnswers
     End Sub
 End Class
 
+''' <summary>
+''' A Windows program that the handlers start by name (explorer.exe, Notepad.Exe), as a script on
+''' PATH that notes the command line it was given, one line a call.
+''' </summary>
+Class ProgramOnPath
+    Implements IDisposable
+    Private ReadOnly searchPath As String = Environment.GetEnvironmentVariable("PATH")
+    Private ReadOnly record As String
+
+    Sub New(name As String)
+        Dim bin = NewFolder()
+        record = Path.Combine(bin, "calls")
+        Dim script = Path.Combine(bin, name)
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$*"" >> '" & record & "'" & vbLf)
+        Process.Start("chmod", "+x """ & script & """").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", bin & Path.PathSeparator & searchPath)
+    End Sub
+
+    ' Waits for the given number of calls and returns their command lines.
+    Function Calls(count As Integer) As String()
+        Pump(Function() File.Exists(record) AndAlso File.ReadAllLines(record).Length >= count, 10)
+        Return If(File.Exists(record), File.ReadAllLines(record), New String() {})
+    End Function
+
+    Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("PATH", searchPath)
+    End Sub
+End Class
+
 Module Handlers
     ' Runs one of a form's event handlers, as a click on its button or menu item does.
     Sub Click(form As Form, handler As String)

@@ -30,9 +30,11 @@ Public Class HelpAndDownloadTests
         Return IO.File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "downloads", name))
     End Function
 
+    ' Even after a pull of a small file has left the shared progress bar's maximum at 0.
     <Fact>
     Public Sub DownloadSoftwareSavesTheApkBesideTheProgram()
         Using program As New ProgramFolder(), answers As New DialogAnswers()
+            SurfaceLab.My.Forms.Progress.ProgressBar1.Maximum = 0
             Click(SurfaceLab.My.Forms.Form1, "downloadSoftwareButton_Click")
 
             answers.WaitForMessage("Download complete")
@@ -101,28 +103,19 @@ Public Class HelpAndDownloadTests
         End Using
     End Sub
 
-    ' Notepad.Exe (here a script that notes what it opens) gets each help text that ships with the program.
+    ' Notepad.Exe gets each help text that ships with the program.
     <Fact>
     Public Sub HelpOpensTheHelpTextsInNotepad()
-        Dim bin = NewFolder()
-        Dim opened = Path.Combine(bin, "opened")
-        IO.File.WriteAllText(Path.Combine(bin, "Notepad.Exe"), "#!/bin/sh" & vbLf & "echo ""$*"" >> '" & opened & "'" & vbLf)
-        Process.Start("chmod", "+x """ & Path.Combine(bin, "Notepad.Exe") & """").WaitForExit()
-        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", bin & Path.PathSeparator & searchPath)
-        Try
+        Using notepad As New ProgramOnPath("Notepad.Exe")
             Dim form As New SurfaceLab.Form1()
             Click(form, "BasicModeToolStripMenuItem_Click")
-            Pump(Function() IO.File.Exists(opened), 10)
+            notepad.Calls(1)
             Click(form, "AdvancedModeToolStripMenuItem_Click")
-            Pump(Function() IO.File.ReadAllLines(opened).Length = 2, 10)
 
-            Dim texts = IO.File.ReadAllLines(opened)
+            Dim texts = notepad.Calls(2)
             Assert.Equal({"README SurfaceAnalystManager.txt", "README SurfaceAnalystManager Advanced.txt"}, texts)
             Assert.All(texts, Sub(text) Assert.True(IO.File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, text))))
-        Finally
-            Environment.SetEnvironmentVariable("PATH", searchPath)
-        End Try
+        End Using
     End Sub
 
     <Fact>

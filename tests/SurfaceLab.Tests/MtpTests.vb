@@ -90,18 +90,10 @@ Public Class MtpTests
 
     <Fact>
     Public Sub OpenOutputShowsTheProgramsFolder()
-        Dim bin = NewFolder()
-        Dim opened = Path.Combine(bin, "opened")
-        IO.File.WriteAllText(Path.Combine(bin, "explorer.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" > '" & opened & "'" & vbLf)
-        Process.Start("chmod", "+x """ & Path.Combine(bin, "explorer.exe") & """").WaitForExit()
-        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", bin & Path.PathSeparator & searchPath)
-        Try
+        Using explorer As New ProgramOnPath("explorer.exe")
             Click(New SurfaceLab.Form1(), "OpenOutputButton_Click")
-            Pump(Function() IO.File.Exists(opened), 10)
-            Assert.Equal(Application.StartupPath, IO.File.ReadAllText(opened).Trim())
-        Finally
-            Environment.SetEnvironmentVariable("PATH", searchPath)
-        End Try
+
+            Assert.Equal({Application.StartupPath}, explorer.Calls(1))
+        End Using
     End Sub
 End Class

@@ -67,6 +67,11 @@ Public Class MtpTests
 
             Assert.StartsWith("Can't find results database", answers.Messages.Single())
         End Using
+        ' Then the program ends (Application.Exit). Under the test host that ends the next modal
+        ' loop at once, which this one takes.
+        Using nextDialog As New Form()
+            Assert.Equal(DialogResult.Cancel, nextDialog.ShowDialog())
+        End Using
     End Sub
 
     ' One results.db, and results_N.db files that convert as one chain.

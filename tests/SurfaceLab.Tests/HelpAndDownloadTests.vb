@@ -80,14 +80,19 @@ Public Class HelpAndDownloadTests
         End Using
     End Sub
 
+    ' What the installer stand-in noted of its run, once it has run.
+    Private Shared Function InstallerRun(program As ProgramFolder) As String
+        Dim log = Path.Combine(program.Folder, "advanced mode install", "installer.log")
+        Pump(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf), 10)
+        Return IO.File.ReadAllText(log).Trim()
+    End Function
+
     <Fact>
     Public Sub InstallDriverStartsTheDriverInstaller()
         Using program As New ProgramFolder(), answers As New DialogAnswers()
             Click(New SurfaceLab.Form1(), "InstallDriverToolStripMenuItem_Click")
 
-            Dim log = Path.Combine(program.Folder, "advanced mode install", "installer.log")
-            Pump(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf), 10)
-            Assert.Equal("AdbDriverInstaller.exe ran with arguments: shell am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main", IO.File.ReadAllText(log).Trim())
+            Assert.Equal("AdbDriverInstaller.exe ran with arguments: shell am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main", InstallerRun(program))
             Assert.StartsWith("Driver installer will now launch", answers.Messages.Single())
         End Using
     End Sub
@@ -97,9 +102,7 @@ Public Class HelpAndDownloadTests
         Using program As New ProgramFolder(), answers As New DialogAnswers()
             Click(New SurfaceLab.Form1(), "InstalldbViewerToolStripMenuItem_Click")
 
-            Dim log = Path.Combine(program.Folder, "advanced mode install", "installer.log")
-            Pump(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).EndsWith(vbLf), 10)
-            Assert.Equal("SQLiteExpertPersSetup.exe ran with arguments:", IO.File.ReadAllText(log).Trim())
+            Assert.Equal("SQLiteExpertPersSetup.exe ran with arguments:", InstallerRun(program))
         End Using
     End Sub
 

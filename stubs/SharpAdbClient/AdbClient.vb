@@ -2,7 +2,6 @@
 ' done by running the adb program in the adb folder beside the running program.
 
 Public Class DeviceData
-    Public Property Serial As String
     Public Property Name As String
 End Class
 
@@ -15,7 +14,7 @@ Public Class AdbClient
         For Each line As String In Text.Encoding.UTF8.GetString(RunAdb("devices -l")).Split(ControlChars.Lf)
             Dim fields As String() = line.Split({" "c, ControlChars.Tab, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
             If fields.Length < 2 OrElse fields(1) <> "device" Then Continue For
-            Dim device As New DeviceData With {.Serial = fields(0), .Name = ""}
+            Dim device As New DeviceData With {.Name = ""}
             For Each field As String In fields
                 If field.StartsWith("device:") Then device.Name = field.Substring("device:".Length)
             Next

@@ -54,15 +54,19 @@ Public Class AdbTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PullProfilesCopiesProfilesIntoTheChosenFolder()
+    ' Pull profiles, Pull log and Pull settings each copy their database into the chosen folder.
+    <Theory>
+    <InlineData("pullProfilesButton_Click", "profiles")>
+    <InlineData("pullLogButton_Click", "log")>
+    <InlineData("PullSettingsButton_Click", "settings")>
+    Public Sub PullCopiesTheDatabaseIntoTheChosenFolder(handler As String, name As String)
         Dim target = NewFolder()
         Using program As New ProgramFolder(), answers As New DialogAnswers(target)
-            IO.File.WriteAllText(Path.Combine(program.Storage, "profiles.db"), "profiles")
+            IO.File.WriteAllText(Path.Combine(program.Storage, name & ".db"), name)
 
-            Click(New SurfaceLab.Form1(), "pullProfilesButton_Click")
+            Click(New SurfaceLab.Form1(), handler)
 
-            Assert.Equal("profiles", IO.File.ReadAllText(Directory.GetFiles(target, "profiles_pulled_*.db").Single()))
+            Assert.Equal(name, IO.File.ReadAllText(Directory.GetFiles(target, name & "_pulled_*.db").Single()))
             Assert.Equal({"Transfer completed."}, answers.Messages)
         End Using
     End Sub
@@ -76,32 +80,6 @@ Public Class AdbTests
 
             Assert.Equal("new profiles", IO.File.ReadAllText(Path.Combine(program.Storage, "profiles.db")))
             Assert.Equal({"Transfer completed"}, answers.Messages)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub PullLogCopiesTheLogIntoTheChosenFolder()
-        Dim target = NewFolder()
-        Using program As New ProgramFolder(), answers As New DialogAnswers(target)
-            IO.File.WriteAllText(Path.Combine(program.Storage, "log.db"), "log")
-
-            Click(New SurfaceLab.Form1(), "pullLogButton_Click")
-
-            Assert.Equal("log", IO.File.ReadAllText(Directory.GetFiles(target, "log_pulled_*.db").Single()))
-            Assert.Equal({"Transfer completed."}, answers.Messages)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub PullSettingsCopiesTheSettingsIntoTheChosenFolder()
-        Dim target = NewFolder()
-        Using program As New ProgramFolder(), answers As New DialogAnswers(target)
-            IO.File.WriteAllText(Path.Combine(program.Storage, "settings.db"), "settings")
-
-            Click(New SurfaceLab.Form1(), "PullSettingsButton_Click")
-
-            Assert.Equal("settings", IO.File.ReadAllText(Directory.GetFiles(target, "settings_pulled_*.db").Single()))
-            Assert.Equal({"Transfer completed."}, answers.Messages)
         End Using
     End Sub
 

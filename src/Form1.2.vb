@@ -65,22 +65,24 @@ Partial Public Class Form1
         Dim logConvertStartInfo As New ProcessStartInfo
         logConvertStartInfo.FileName = Application.StartupPath & "\sqlite_export_windows\sqlite_export_cmd.exe"
 
-        Dim logCSV As String = logDB.TrimEnd(New Char() {"."c, "d"c, "b"c}) & ".csv"
+        Dim logCSV As String = Path.ChangeExtension(logDB, ".csv")
 
         Dim connection As New System.Data.SQLite.SQLiteConnection
         connection.ConnectionString = "Data Source=" & logDB & ";"
 
+        ' SQLite reads the file only at the first query, so a file it cannot read fails at the count.
+        Dim linecount As Integer
         Try
             connection.Open()
-        Catch
+            Using command = connection.CreateCommand
+                command.CommandText = "SELECT COUNT(*) FROM table1"
+                linecount = Convert.ToInt32(command.ExecuteScalar())
+            End Using
+        Catch ex As Exception
+            connection.Close()
+            MsgBox("Can't read the log database: " & ex.Message)
             Return
         End Try
-
-        Dim linecount As Integer
-        Using command = connection.CreateCommand
-            command.CommandText = "SELECT COUNT(*) FROM table1"
-            linecount = Convert.ToInt32(command.ExecuteScalar())
-        End Using
 
         Progress.Show()
         Dim writer As IO.StreamWriter
@@ -92,24 +94,28 @@ Partial Public Class Form1
 
         Progress.ProgressBar1.Minimum = 0
         Progress.ProgressBar1.Maximum = linecount
-        For y As Integer = 0 To linecount - 1
-            Progress.Label1.Text = "Converting log entry " & (y + 1) & " of " & linecount
-            Progress.Label1.Refresh()
-            Progress.ProgressBar1.Value = y
-            logCommand.CommandText = "SELECT * FROM table1 LIMIT 1 OFFSET " & y
-            Dim reader = logCommand.ExecuteReader()
-            While reader.Read()
+        Try
+            For y As Integer = 0 To linecount - 1
+                Progress.Label1.Text = "Converting log entry " & (y + 1) & " of " & linecount
+                Progress.Label1.Refresh()
+                Progress.ProgressBar1.Value = y
+                logCommand.CommandText = "SELECT * FROM table1 LIMIT 1 OFFSET " & y
+                Dim reader = logCommand.ExecuteReader()
+                While reader.Read()
 
-                writer.WriteLine(reader("username") & "," & reader("timestamp") & "," & reader("action"))
-                Application.DoEvents()
+                    writer.WriteLine(reader("username") & "," & reader("timestamp") & "," & reader("action"))
+                    Application.DoEvents()
 
-            End While
+                End While
 
+                reader.Close()
+            Next
+        Finally
             logCommand.Dispose()
-        Next
-        connection.Close()
-        writer.Close()
-        Progress.Hide()
+            connection.Close()
+            writer.Close()
+            Progress.Hide()
+        End Try
     End Sub
 
     Private Sub PullSettingsButton_Click(sender As Object, e As EventArgs) Handles PullSettingsButton.Click
@@ -175,7 +181,11 @@ Partial Public Class Form1
         While Not transferProcess.HasExited
             System.Threading.Thread.Sleep(1000)
         End While
-        MsgBox("Transfer completed")
+        If transferProcess.ExitCode = 0 Then
+            MsgBox("Transfer completed")
+        Else
+            MsgBox("Transfer failed, please make sure Surface Analyst is plugged in and turned on.")
+        End If
     End Sub
 
 

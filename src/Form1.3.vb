@@ -1416,9 +1416,10 @@ Partial Public Class Form1
                     ' in the middle of a conversion.
                     Application.DoEvents()
                 End While
-                SQLcommand.Dispose()
+                SQLreader.Close()
             Next
 
+            SQLcommand.Dispose()
             SQLconnect.Close()
         Next
 

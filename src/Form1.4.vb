@@ -201,9 +201,6 @@ Partial Public Class Form1
         fileList = New List(Of PortableDeviceObject)
 
         For Each item As PortableDeviceObject In folder.Files
-            If TypeOf item Is PortableDeviceFolder Then
-                DisplayFolderContents(device, DirectCast(item, PortableDeviceFolder))
-            End If
             If TypeOf item Is PortableDeviceFile Then
 
                 If DirectCast(item, PortableDeviceFile).filename.StartsWith("results_") And DirectCast(item, PortableDeviceFile).filename.EndsWith(".db") Then
@@ -262,9 +259,12 @@ Partial Public Class Form1
             t.Start(paramsmulti)
 
             Dim byteSize2 As Long = 0
+            ' A transfer that fails leaves its file short, so the wait also ends with the worker.
+            Dim workerDone As Boolean = False
 
-            While totalSize > byteSize2
-
+            While totalSize > byteSize2 And Not workerDone
+                ' Read before the sizes, so that a finished worker's files are measured whole.
+                workerDone = Not t.IsAlive
                 Dim byteSize As Long = 0
                 For Each item As PortableDeviceObject In fileList
                     Dim fileToInspect As String = dirout & DirectCast(item, PortableDeviceFile).filename
@@ -290,16 +290,12 @@ Partial Public Class Form1
                 System.Windows.Forms.Application.DoEvents()
                 Progress.Label1.Refresh()
             End While
+            If totalSize > byteSize2 Then foundResultsDb = False
 
             Progress.Hide()
         Else
 
             For Each item As PortableDeviceObject In folder.Files
-                If TypeOf item Is PortableDeviceFolder Then
-
-                    DisplayFolderContents(device, DirectCast(item, PortableDeviceFolder))
-
-                End If
                 If TypeOf item Is PortableDeviceFile Then
 
                     Dim pdFile = DirectCast(item, PortableDeviceFile)
@@ -355,8 +351,12 @@ Partial Public Class Form1
 
                         Dim byteSize2 As Long = 0
                         Dim fileBytes As Long = CLng(fileSize)
+                        ' A transfer that fails leaves the file short, so the wait also ends with the worker.
+                        Dim workerDone As Boolean = False
 
-                        While fileBytes > byteSize2
+                        While fileBytes > byteSize2 And Not workerDone
+                            ' Read before the size, so that a finished worker's file is measured whole.
+                            workerDone = Not t.IsAlive
 
                             Dim fileToInspect As String = fileout2
 
@@ -378,8 +378,10 @@ Partial Public Class Form1
                             System.Windows.Forms.Application.DoEvents()
                             Progress.Label1.Refresh()
                         End While
+                        ' Nothing is deleted from the instrument, or converted, after a short copy.
+                        If fileBytes > byteSize2 Then foundResultsDb = False
 
-                        If DToolStripMenuItem.Checked Then
+                        If DToolStripMenuItem.Checked And foundResultsDb Then
 
                             params.device.DeleteFile(DirectCast(params.item, PortableDeviceFile))
 

@@ -207,6 +207,12 @@ Partial Public Class Form1
                     End If
                 Loop Until (pullresultsProcess.WaitForExit(1000))
 
+                If pullresultsProcess.ExitCode = 0 Then
+                    installSucceeded = True
+                Else
+                    MsgBox("Error exit code [" & pullresultsProcess.ExitCode & "] please write down the error code and contact BELVILOR")
+                End If
+
             ElseIf pullresultsProcess.ExitCode = 0 Then
                 'success
                 Console.WriteLine("Success")
@@ -215,6 +221,7 @@ Partial Public Class Form1
                 Console.WriteLine("Exit code not 0 or 1, probably hit 'cancel' button thus blacklisting device")
                 MsgBox("Error exit code [" & pullresultsProcess.ExitCode & "] please write down the error code and contact BELVILOR")
                 pullresultsProcess.Close()
+                My.Forms.Form2.Hide()
                 Exit Sub
             End If
         Finally
@@ -332,10 +339,8 @@ Partial Public Class Form1
         Dim ms As New MemoryStream
         ' write blob data to stream
         ms.Write(pData, 0, Convert.ToInt32(pData.Length))
-        ' code the stream into GDI bitmap
+        ' code the stream into GDI bitmap, which reads from the stream for as long as it lives
         Dim bm As New Bitmap(ms, False)
-        ' dispose stream
-        ms.Dispose()
         ' return the bitmap to calling procedure or form
         Return bm
     End Function
@@ -420,7 +425,11 @@ Partial Public Class Form1
         While Not pullresultsProcess.HasExited
             System.Threading.Thread.Sleep(1000)
         End While
-        MsgBox("Transfer completed")
+        If pullresultsProcess.ExitCode = 0 Then
+            MsgBox("Transfer completed")
+        Else
+            MsgBox("Transfer failed, please make sure Surface Analyst is plugged in and turned on.")
+        End If
 
     End Sub
 
@@ -453,6 +462,12 @@ Partial Public Class Form1
     Private Shared Sub DownloadDataCallback(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
 
         Progress.Hide()
+        If e.Error IsNot Nothing Then
+            My.Forms.Form1.installSoftware = False
+            My.Forms.Form1.installBetaSoftware = False
+            MsgBox("Download failed: " & e.Error.Message)
+            Exit Sub
+        End If
         If My.Forms.Form1.installSoftware = False And My.Forms.Form1.installBetaSoftware = False Then
             MsgBox("Download complete")
         End If

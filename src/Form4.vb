@@ -101,13 +101,16 @@ Public Class Form4
             Console.WriteLine("BackgroundWorker1_RunWorkerCompleted " & e.Error.ToString)
         End If
         Try
+            ' The frame that is replaced is released; a failed fetch leaves the same frame in place.
+            Dim shownImage As System.Drawing.Image = PictureBox1.Image
             PictureBox1.Image = theimage
+            If shownImage IsNot Nothing AndAlso shownImage IsNot theimage Then shownImage.Dispose()
 
 
             ' Hiding the form stops the loop, because nothing restarts the worker.
             If Me.Visible Then
                 If Not e.Error Is Nothing Or failedGet Then
-                    Console.WriteLine(e.Error.ToString)
+                    Console.WriteLine(e.Error)
 
                     Me.Hide()
 

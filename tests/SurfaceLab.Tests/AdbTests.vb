@@ -41,15 +41,15 @@ Public Class AdbTests
         End Using
     End Sub
 
-    ' adb's exit code 1 (here: no instrument) restarts the install once; no success is reported.
+    ' adb's exit code 1 (here: no instrument) restarts the install once; its failure is reported.
     <Fact>
-    Public Sub UpdateThatFailsReportsNoSuccess()
+    Public Sub UpdateThatFailsReportsTheFailure()
         Dim update = Path.Combine(NewFolder(), "tool.sa_update")
         IO.File.WriteAllText(update, "package")
         Using program As New ProgramFolder(connected:=False), answers As New DialogAnswers(update)
             Click(New SurfaceLab.Form1(), "UpdateSAButton_Click")
 
-            Assert.Empty(answers.Messages)
+            Assert.Equal({"Error exit code [1] please write down the error code and contact BELVILOR"}, answers.Messages)
             Assert.False(SurfaceLab.My.Forms.Form2.Visible)
         End Using
     End Sub
@@ -83,13 +83,19 @@ Public Class AdbTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PullWithoutInstrumentReportsTheFailure()
+    ' A pull is given the folder, a push the database, to transfer.
+    <Theory>
+    <InlineData("PullSettingsButton_Click")>
+    <InlineData("PushSettingsButton_Click")>
+    <InlineData("pushProfilesButton_Click")>
+    Public Sub TransferWithoutInstrumentReportsTheFailure(handler As String)
         Dim target = NewFolder()
-        Using program As New ProgramFolder(connected:=False), answers As New DialogAnswers(target)
-            Click(New SurfaceLab.Form1(), "PullSettingsButton_Click")
+        Dim local = Path.Combine(target, "mine.db")
+        IO.File.WriteAllText(local, "mine")
+        Using program As New ProgramFolder(connected:=False), answers As New DialogAnswers(If(handler.StartsWith("Pull"), target, local))
+            Click(New SurfaceLab.Form1(), handler)
 
-            Assert.Empty(Directory.GetFiles(target))
+            Assert.Equal({local}, Directory.GetFiles(target))
             Assert.Equal({"Transfer failed, please make sure Surface Analyst is plugged in and turned on."}, answers.Messages)
         End Using
     End Sub

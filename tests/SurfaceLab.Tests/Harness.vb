@@ -49,6 +49,8 @@ End Class
 Class DialogAnswers
     Implements IDisposable
     Public ReadOnly Messages As New List(Of String)
+    ' What the user does while each dialog is open, before it is answered.
+    Public WhileOpen As Action
     Private ReadOnly replies As Queue(Of String)
     Private ReadOnly answered As New HashSet(Of Form)
     Private ReadOnly timer As New Timer With {.Interval = 50}
@@ -62,6 +64,7 @@ Class DialogAnswers
     Private Sub Answer(sender As Object, e As EventArgs)
         For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).Except(answered).ToList()
             answered.Add(dialog)
+            If WhileOpen IsNot Nothing Then WhileOpen()
             Dim message = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If message IsNot Nothing Then
                 Messages.Add(message.GetValue(dialog))

@@ -54,6 +54,19 @@ Public Class HelpAndDownloadTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DownloadUpdateWithoutNetworkInstallsNothing()
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
+        Using program As New ProgramFolder(), answers As New DialogAnswers()
+            Click(SurfaceLab.My.Forms.Form1, "downloadUpdateButton_Click")
+
+            answers.WaitForMessage("Download failed")
+            Pump(Function() False, 2)
+            Assert.Equal(2, answers.Messages.Count)
+            Assert.False(Directory.Exists(Path.Combine(program.Device, "data", "app")))
+        End Using
+    End Sub
+
     ' The beta needs the password; a wrong one does nothing.
     <Fact>
     Public Sub DownloadBetaOnlyWithThePassword()

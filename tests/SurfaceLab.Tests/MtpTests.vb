@@ -48,6 +48,55 @@ Public Class MtpTests
         End Using
     End Sub
 
+    ' A subfolder's results.db is pulled once, after one folder dialog.
+    <Fact>
+    Public Sub ResultsInASubfolderArePulledOnce()
+        Dim target = NewFolder()
+        Dim again = NewFolder()
+        Using program As New ProgramFolder(), answers As New DialogAnswers(target, again, again)
+            Directory.CreateDirectory(Path.Combine(program.Storage, "sub"))
+            IO.File.WriteAllText(Path.Combine(program.Storage, "sub", "results.db"), "results")
+
+            Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+            Assert.Equal({"results.db"}, Pulled(target))
+            Assert.Empty(Directory.GetDirectories(again))
+        End Using
+    End Sub
+
+    ' The instrument is unplugged while the output folder is chosen: the pull stops waiting for
+    ' the files and says that no results were found, for results.db and for results_N.db files.
+    <Fact>
+    Public Sub UnpluggedDuringThePullSaysSo()
+        For Each names In {({"results.db"}), ({"results_1.db", "results_2.db"})}
+            Dim target = NewFolder()
+            Using program As New ProgramFolder(), answers As New DialogAnswers(target), late As New Timer With {.Interval = 15000}
+                Dim unplugged = Path.Combine(program.Device, "unplugged")
+                For Each name In names
+                    IO.File.WriteAllText(Path.Combine(program.Storage, name), name)
+                Next
+                answers.WhileOpen = Sub() If Directory.Exists(program.Storage) Then Directory.Move(program.Storage, unplugged)
+                ' A pull that waits on regardless is ended by copying the files in.
+                AddHandler late.Tick, Sub()
+                                          late.Stop()
+                                          For Each name In names
+                                              IO.File.Copy(Path.Combine(unplugged, name), Path.Combine(Directory.GetDirectories(target, "export_*").Single(), name))
+                                          Next
+                                      End Sub
+                late.Start()
+
+                Click(New SurfaceLab.Form1(), "MTPPullButton_Click")
+
+                Assert.True(late.Enabled)
+                Assert.StartsWith("Can't find results database", answers.Messages.Single())
+            End Using
+            ' Then the program ends (Application.Exit), which the next modal loop takes.
+            Using nextDialog As New Form()
+                nextDialog.ShowDialog()
+            End Using
+        Next
+    End Sub
+
     <Fact>
     Public Sub CancelledFolderDialogPullsNothing()
         Using program As New ProgramFolder(), answers As New DialogAnswers(CType(Nothing, String))

@@ -12,6 +12,8 @@ Public Class ViewerTests
             Assert.Equal(New Size(320, 240), first.Size)
             Pump(Function() viewer.PictureBox1.Image IsNot first)
             Assert.NotSame(first, viewer.PictureBox1.Image)
+            ' The replaced frame is released.
+            Assert.Throws(Of ArgumentException)(Function() first.Width)
 
             Dim middle As New MouseEventArgs(MouseButtons.Left, 1, viewer.PictureBox1.Width \ 2, viewer.PictureBox1.Height \ 2, 0)
             viewer.GetType().GetMethod("PictureBox1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.PictureBox1, middle})

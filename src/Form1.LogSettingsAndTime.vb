@@ -170,12 +170,10 @@ Partial Public Class Form1
 
         transferFrom = """" & transferFrom & """"
 
-        Dim oldtransferFrom As String = transferFrom
-
         Dim transferStartInfo As New ProcessStartInfo
         transferStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
 
-        transferStartInfo.Arguments = "push " & oldtransferFrom & " /data/data/BELVILOR.SurfaceAnalyst/files/settings.db"
+        transferStartInfo.Arguments = "push " & transferFrom & " /data/data/BELVILOR.SurfaceAnalyst/files/settings.db"
         transferStartInfo.WindowStyle = ProcessWindowStyle.Hidden
         Dim transferProcess = Process.Start(transferStartInfo)
         While Not transferProcess.HasExited
@@ -235,9 +233,8 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim file As Threading.Thread
-        file = New Threading.Thread(AddressOf convertDB)
-        file.Start(sourceDB)
+        Dim conversionThread As New Threading.Thread(AddressOf convertDB)
+        conversionThread.Start(sourceDB)
     End Sub
 
 End Class

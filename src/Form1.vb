@@ -40,23 +40,23 @@ Partial Public Class Form1
 
 
         ' Create new ProcessStartInfo from command line
-        Dim pullresultsStartInfo As New ProcessStartInfo
+        Dim listResultsStartInfo As New ProcessStartInfo
 
         ' Set the FileName property
-        pullresultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
+        listResultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
 
         'build list of results.db files
-        pullresultsStartInfo.Arguments = "shell ls storage/sdcard0/results*.db"
+        listResultsStartInfo.Arguments = "shell ls storage/sdcard0/results*.db"
 
         ' Redirect output
-        pullresultsStartInfo.RedirectStandardOutput = True
-        pullresultsStartInfo.UseShellExecute = False
+        listResultsStartInfo.RedirectStandardOutput = True
+        listResultsStartInfo.UseShellExecute = False
 
         ' Hide command window
-        pullresultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        listResultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
         ' Start the process
-        Dim buildLists As Process = Process.Start(pullresultsStartInfo)
+        Dim buildLists As Process = Process.Start(listResultsStartInfo)
         Dim resultsdblist As New List(Of String)
         Using myRead As System.IO.StreamReader = buildLists.StandardOutput
             Dim line As String
@@ -85,18 +85,18 @@ Partial Public Class Form1
         'build out folder
         Dim folderPath As String
         folderPath = Application.StartupPath & "\export_" & DateTime.Now.ToString().Replace(":", "_").Replace("/", "_") & "\"
-        MsgBox("This will take awhile, please wait until complete message appears before disconnecting or trying to open the database, press OK to start transfer." & Chr(13) & Chr(10) & "Output directory:" & Chr(13) & Chr(10) & folderPath)
+        MsgBox("This will take awhile, please wait until complete message appears before disconnecting or trying to open the database, press OK to start transfer." & vbCrLf & "Output directory:" & vbCrLf & folderPath)
 
         'transfer each results database
         For Each _FileName As String In resultsdblist
             Console.WriteLine("getting: " & _FileName)
-            Dim pullresultsStartInfo2 As New ProcessStartInfo
-            pullresultsStartInfo2.FileName = Application.StartupPath & "\adb\adb.exe"
+            Dim pullresultsStartInfo As New ProcessStartInfo
+            pullresultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
             Dim pulldest As String = """" & folderPath + _FileName & """"
-            pullresultsStartInfo2.Arguments = "pull storage/sdcard0/" + _FileName + " " + pulldest
-            pullresultsStartInfo2.WindowStyle = ProcessWindowStyle.Hidden
-            Dim pullresultsProcess2 As Process = Process.Start(pullresultsStartInfo2)
-            While Not pullresultsProcess2.HasExited
+            pullresultsStartInfo.Arguments = "pull storage/sdcard0/" + _FileName + " " + pulldest
+            pullresultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+            Dim pullresultsProcess As Process = Process.Start(pullresultsStartInfo)
+            While Not pullresultsProcess.HasExited
                 System.Threading.Thread.Sleep(1000)
             End While
         Next
@@ -124,12 +124,11 @@ Partial Public Class Form1
 
         'begin update
         strfilename = """" & strfilename & """"
-        Dim localCopy As String = strfilename
-        Dim pullresultsStartInfo As New ProcessStartInfo
-        pullresultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
-        pullresultsStartInfo.Arguments = "install -r " & localCopy
-        pullresultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        Dim pullresultsProcess As Process = Process.Start(pullresultsStartInfo)
+        Dim installStartInfo As New ProcessStartInfo
+        installStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
+        installStartInfo.Arguments = "install -r " & strfilename
+        installStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        Dim installProcess As Process = Process.Start(installStartInfo)
         Dim installSucceeded As Boolean = False
 
         Try
@@ -143,7 +142,7 @@ Partial Public Class Form1
 
                 'exit if user closes dialog
                 If My.Forms.Form2.Visible = False Then
-                    pullresultsProcess.Close()
+                    installProcess.Close()
                     Exit Sub
                 End If
 
@@ -156,14 +155,14 @@ Partial Public Class Form1
 
                 System.Console.WriteLine("numberOfSecondsLoops " & loopCounter)
 
-                If Not pullresultsProcess.HasExited Then
-                    pullresultsProcess.Refresh()
+                If Not installProcess.HasExited Then
+                    installProcess.Refresh()
                     Console.WriteLine()
 
-                    Console.WriteLine("{0} -", pullresultsProcess.ToString)
+                    Console.WriteLine("{0} -", installProcess.ToString)
                     Console.WriteLine("-------------------------------------")
 
-                    If pullresultsProcess.Responding Then
+                    If installProcess.Responding Then
                         Console.WriteLine("Status = Running")
                     Else
                         Console.WriteLine("Status = Not Responding")
@@ -174,70 +173,70 @@ Partial Public Class Form1
                 If loopCounter > 60 Then
                     Console.WriteLine("Device authorization timeout. Please make sure the Surface Analyst is plugged into the PC.")
                     MsgBox("Device authorization timeout. Please make sure the Surface Analyst is plugged into the PC.")
-                    pullresultsProcess.Close()
+                    installProcess.Close()
                     My.Forms.Form2.Hide()
                     Exit Sub
                 End If
 
-            Loop Until (pullresultsProcess.WaitForExit(1000))
+            Loop Until (installProcess.WaitForExit(1000))
 
             Console.WriteLine()
-            Console.WriteLine("Process exit code: {0}", pullresultsProcess.ExitCode)
+            Console.WriteLine("Process exit code: {0}", installProcess.ExitCode)
 
             'if process returns '1' then it was accepted
-            If pullresultsProcess.ExitCode = 1 Then
+            If installProcess.ExitCode = 1 Then
 
                 Console.WriteLine("restarting install, since user selected trust")
-                pullresultsProcess = Process.Start(pullresultsStartInfo)
+                installProcess = Process.Start(installStartInfo)
 
                 'wait for process exit
                 Do
-                    If Not pullresultsProcess.HasExited Then
-                        pullresultsProcess.Refresh()
+                    If Not installProcess.HasExited Then
+                        installProcess.Refresh()
                         Console.WriteLine()
 
-                        Console.WriteLine("{0} -", pullresultsProcess.ToString)
+                        Console.WriteLine("{0} -", installProcess.ToString)
                         Console.WriteLine("-------------------------------------")
 
-                        If pullresultsProcess.Responding Then
+                        If installProcess.Responding Then
                             Console.WriteLine("Status = Running")
                         Else
                             Console.WriteLine("Status = Not Responding")
                         End If
                     End If
-                Loop Until (pullresultsProcess.WaitForExit(1000))
+                Loop Until (installProcess.WaitForExit(1000))
 
-                If pullresultsProcess.ExitCode = 0 Then
+                If installProcess.ExitCode = 0 Then
                     installSucceeded = True
                 Else
-                    MsgBox("Error exit code [" & pullresultsProcess.ExitCode & "] please write down the error code and contact BELVILOR")
+                    MsgBox("Error exit code [" & installProcess.ExitCode & "] please write down the error code and contact BELVILOR")
                 End If
 
-            ElseIf pullresultsProcess.ExitCode = 0 Then
+            ElseIf installProcess.ExitCode = 0 Then
                 'success
                 Console.WriteLine("Success")
                 installSucceeded = True
             Else
                 Console.WriteLine("Exit code not 0 or 1, probably hit 'cancel' button thus blacklisting device")
-                MsgBox("Error exit code [" & pullresultsProcess.ExitCode & "] please write down the error code and contact BELVILOR")
-                pullresultsProcess.Close()
+                MsgBox("Error exit code [" & installProcess.ExitCode & "] please write down the error code and contact BELVILOR")
+                installProcess.Close()
                 My.Forms.Form2.Hide()
                 Exit Sub
             End If
         Finally
-            If Not pullresultsProcess Is Nothing Then
-                pullresultsProcess.Close()
+            If Not installProcess Is Nothing Then
+                installProcess.Close()
             End If
         End Try
 
         My.Forms.Form2.Hide()
 
         'launch result
-        Dim pullresultsStartInfo2 As New ProcessStartInfo
-        pullresultsStartInfo2.FileName = Application.StartupPath & "\adb\adb.exe"
-        pullresultsStartInfo2.Arguments = "shell am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main"
-        pullresultsStartInfo2.WindowStyle = ProcessWindowStyle.Hidden
-        Dim pullresultsProcess2 As Process = Process.Start(pullresultsStartInfo2)
+        Dim launchStartInfo As New ProcessStartInfo
+        launchStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
+        launchStartInfo.Arguments = "shell am start -n BELVILOR.SurfaceAnalyst/BELVILOR.SurfaceAnalyst.main"
+        launchStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        Process.Start(launchStartInfo)
         If installSucceeded = True Then
 
             Application.DoEvents()
@@ -338,7 +337,7 @@ Partial Public Class Form1
         ' create stream for image byte array
         Dim ms As New MemoryStream
         ' write blob data to stream
-        ms.Write(pData, 0, Convert.ToInt32(pData.Length))
+        ms.Write(pData, 0, pData.Length)
         ' code the stream into GDI bitmap, which reads from the stream for as long as it lives
         Dim bm As New Bitmap(ms, False)
         ' return the bitmap to calling procedure or form
@@ -348,10 +347,10 @@ Partial Public Class Form1
     Private Sub pullProfilesButton_Click(sender As Object, e As EventArgs) Handles pullProfilesButton.Click
 
         ' Create new ProcessStartInfo from command line
-        Dim pullresultsStartInfo As New ProcessStartInfo
+        Dim pullProfilesStartInfo As New ProcessStartInfo
 
         ' Set the FileName property
-        pullresultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
+        pullProfilesStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
 
         'get folder path for pulled profiles
         Dim _folderName As String = ""
@@ -375,22 +374,22 @@ Partial Public Class Form1
         'transfer the profiles.db
         transferTo = """" & _folderName & "\profiles_pulled_" & DateTime.Now.ToString().Replace(":", "_").Replace("/", "_") & ".db" & """"
         Console.WriteLine(transferTo)
-        pullresultsStartInfo.Arguments = "pull storage/sdcard0/profiles.db " & transferTo
-        Console.WriteLine(pullresultsStartInfo.Arguments)
+        pullProfilesStartInfo.Arguments = "pull storage/sdcard0/profiles.db " & transferTo
+        Console.WriteLine(pullProfilesStartInfo.Arguments)
 
         ' Hide command window
-        pullresultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        pullProfilesStartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
         ' Start the process
-        Dim buildLists As Process = Process.Start(pullresultsStartInfo)
-        While Not buildLists.HasExited
+        Dim pullProfilesProcess As Process = Process.Start(pullProfilesStartInfo)
+        While Not pullProfilesProcess.HasExited
             System.Threading.Thread.Sleep(1000)
         End While
 
         Console.WriteLine()
-        Console.WriteLine("Process exit code: {0}", buildLists.ExitCode)
+        Console.WriteLine("Process exit code: {0}", pullProfilesProcess.ExitCode)
 
-        If buildLists.ExitCode = 0 Then
+        If pullProfilesProcess.ExitCode = 0 Then
             MsgBox("Transfer completed.")
         Else
             MsgBox("Transfer failed, please make sure Surface Analyst is plugged in and turned on.")
@@ -416,16 +415,15 @@ Partial Public Class Form1
         filename = """" & filename & """"
 
         'carry on
-        Dim localCopy As String = filename
-        Dim pullresultsStartInfo As New ProcessStartInfo
-        pullresultsStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
-        pullresultsStartInfo.Arguments = "push " & localCopy & " storage/sdcard0/profiles.db"
-        pullresultsStartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        Dim pullresultsProcess As Process = Process.Start(pullresultsStartInfo)
-        While Not pullresultsProcess.HasExited
+        Dim pushStartInfo As New ProcessStartInfo
+        pushStartInfo.FileName = Application.StartupPath & "\adb\adb.exe"
+        pushStartInfo.Arguments = "push " & filename & " storage/sdcard0/profiles.db"
+        pushStartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        Dim pushProcess As Process = Process.Start(pushStartInfo)
+        While Not pushProcess.HasExited
             System.Threading.Thread.Sleep(1000)
         End While
-        If pullresultsProcess.ExitCode = 0 Then
+        If pushProcess.ExitCode = 0 Then
             MsgBox("Transfer completed")
         Else
             MsgBox("Transfer failed, please make sure Surface Analyst is plugged in and turned on.")
@@ -435,8 +433,7 @@ Partial Public Class Form1
 
     Private Sub downloadSoftwareButton_Click(sender As Object, e As EventArgs) Handles downloadSoftwareButton.Click
 
-        Dim filename As String = "SurfaceAnalyst.apk"
-        filename = Application.StartupPath & "\SurfaceAnalyst.apk"
+        Dim filename As String = Application.StartupPath & "\SurfaceAnalyst.apk"
 
         DownloadFile("http://downloads.example/SurfaceAnalyst.apk", filename)
 
@@ -447,8 +444,8 @@ Partial Public Class Form1
         ' The progress window is shared with the pulls and conversions, which set their own maximum.
         Progress.ProgressBar1.Maximum = 100
 
-        RemoveHandler WC.DownloadFileCompleted, AddressOf Me.DownloadDataCallback
-        AddHandler WC.DownloadFileCompleted, AddressOf Me.DownloadDataCallback
+        RemoveHandler WC.DownloadFileCompleted, AddressOf DownloadDataCallback
+        AddHandler WC.DownloadFileCompleted, AddressOf DownloadDataCallback
 
         WC.DownloadFileAsync(New System.Uri(_URL), _SaveAs)
 

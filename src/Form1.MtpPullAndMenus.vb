@@ -10,7 +10,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Function ReplaceCRLFAndComma(ByVal instring As String) As String
-        Return instring.Replace(Chr(13) & Chr(10), "").Replace(",", ";")
+        Return instring.Replace(vbCrLf, "").Replace(",", ";")
     End Function
     Private Function BuildBatchStringFromFieldData(ByVal batchString As String,
                                                    ByVal separator As String,
@@ -20,7 +20,7 @@ Partial Public Class Form1
 
         Dim jsonDict As Dictionary(Of String, String) = Json2Map(batchString)
         Dim dummyCR As String = ","
-        If withCR Then dummyCR = Chr(13) & Chr(10)
+        If withCR Then dummyCR = vbCrLf
 
         Dim result As String = ""
 
@@ -107,11 +107,11 @@ Partial Public Class Form1
     End Function
 
     Private Sub Form1_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles Me.DragDrop
-        Dim FI() As String = e.Data.GetData(DataFormats.FileDrop)
+        Dim droppedFiles() As String = e.Data.GetData(DataFormats.FileDrop)
 
 
 
-        For Each FilePath As String In FI
+        For Each FilePath As String In droppedFiles
 
             convertDB(FilePath)
 
@@ -150,7 +150,7 @@ Partial Public Class Form1
             For Each item As PortableDeviceObject In folder.Files
                 Console.WriteLine(item.Name)
 
-                DisplayObject(device, item)
+                PullResultsFromObject(device, item)
 
             Next
             device.Disconnect()
@@ -165,22 +165,22 @@ Partial Public Class Form1
 
     End Sub
 
-    Sub DisplayObject(device As PortableDevice, portableDeviceObject As PortableDeviceObject)
+    Sub PullResultsFromObject(device As PortableDevice, portableDeviceObject As PortableDeviceObject)
 
         If TypeOf portableDeviceObject Is PortableDeviceFolder Then
 
-            DisplayFolderContents(device, DirectCast(portableDeviceObject, PortableDeviceFolder))
+            PullResultsFromFolder(device, DirectCast(portableDeviceObject, PortableDeviceFolder))
 
         End If
     End Sub
 
-    Sub DisplayFolderContents(device As PortableDevice, folder As PortableDeviceFolder)
+    Sub PullResultsFromFolder(device As PortableDevice, folder As PortableDeviceFolder)
 
         Dim foundOldDB As Boolean = False
 
         For Each item As PortableDeviceObject In folder.Files
             If TypeOf item Is PortableDeviceFolder Then
-                DisplayFolderContents(device, DirectCast(item, PortableDeviceFolder))
+                PullResultsFromFolder(device, DirectCast(item, PortableDeviceFolder))
             End If
             If TypeOf item Is PortableDeviceFile Then
 
@@ -208,7 +208,7 @@ Partial Public Class Form1
                     Console.WriteLine("Found new results db: " & DirectCast(item, PortableDeviceFile).filename)
                     foundMultiDB = True
                     fileList.Add(item)
-                    totalSize += CLng(DirectCast(item, PortableDeviceFile).size)
+                    totalSize += DirectCast(item, PortableDeviceFile).size
                     Console.WriteLine("new totalSize: " & CStr(totalSize))
                 End If
 
@@ -219,27 +219,23 @@ Partial Public Class Form1
             foundResultsDb = True
             foundMultiDbs = True
 
-            Dim totalSize2 As String = CStr(totalSize)
-
-
-            Dim Bytes As String = SetBytes(totalSize2)
+            Dim totalSizeText As String = FormatBytes(CStr(totalSize))
 
             Progress.ProgressBar1.Value = 0
             Progress.ProgressBar1.Minimum = 0
-            Dim Bytes2 As Integer = CInt(totalSize2 / 1000)
-            Progress.ProgressBar1.Maximum = Bytes2
+            Progress.ProgressBar1.Maximum = CInt(totalSize / 1000)
 
             ' Show the progress dialog.
             Progress.Show()
 
             Dim dirout As String
             dirout = Application.StartupPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
-            Dim f As New FolderBrowserDialog
-            f.ShowNewFolderButton = True
-            f.Description = "Choose output location."
+            Dim folderDialog As New FolderBrowserDialog
+            folderDialog.ShowNewFolderButton = True
+            folderDialog.Description = "Choose output location."
 
-            If f.ShowDialog = DialogResult.OK Then
-                dirout = f.SelectedPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
+            If folderDialog.ShowDialog = DialogResult.OK Then
+                dirout = folderDialog.SelectedPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
                 Progress.destinationLabel.Text = "Destination: " & dirout
             Else
                 foundResultsDb = False
@@ -258,11 +254,11 @@ Partial Public Class Form1
             Dim t As Thread = New System.Threading.Thread(AddressOf DoWorkMultipleFiles)
             t.Start(paramsmulti)
 
-            Dim byteSize2 As Long = 0
+            Dim copiedBytes As Long = 0
             ' A transfer that fails leaves its file short, so the wait also ends with the worker.
             Dim workerDone As Boolean = False
 
-            While totalSize > byteSize2 And Not workerDone
+            While totalSize > copiedBytes And Not workerDone
                 ' Read before the sizes, so that a finished worker's files are measured whole.
                 workerDone = Not t.IsAlive
                 Dim byteSize As Long = 0
@@ -271,26 +267,25 @@ Partial Public Class Form1
 
                     Dim file As System.IO.FileInfo
                     file = New System.IO.FileInfo(fileToInspect)
-                    Dim fileexists As Boolean = file.Exists
                     If file.Exists Then
                         byteSize += file.Length
                     End If
 
                 Next
 
-                byteSize2 = byteSize
+                copiedBytes = byteSize
                 ' Increment the progress bar.
-                Progress.Label1.Text = "Copied " & SetBytes(CStr(byteSize2)) & " of " & Bytes
+                Progress.Label1.Text = "Copied " & FormatBytes(CStr(copiedBytes)) & " of " & totalSizeText
 
-                If byteSize2 / 1000 >= Progress.ProgressBar1.Minimum And byteSize2 / 1000 <= Progress.ProgressBar1.Maximum Then
-                    Progress.ProgressBar1.Value = CInt(byteSize2 / 1000)
+                If copiedBytes / 1000 >= Progress.ProgressBar1.Minimum And copiedBytes / 1000 <= Progress.ProgressBar1.Maximum Then
+                    Progress.ProgressBar1.Value = CInt(copiedBytes / 1000)
                 End If
 
 
                 System.Windows.Forms.Application.DoEvents()
                 Progress.Label1.Refresh()
             End While
-            If totalSize > byteSize2 Then foundResultsDb = False
+            If totalSize > copiedBytes Then foundResultsDb = False
 
             Progress.Hide()
         Else
@@ -308,24 +303,23 @@ Partial Public Class Form1
                         Dim fileSize As String = pdFile.size
 
 
-                        Dim Bytes As String = SetBytes(fileSize)
+                        Dim totalSizeText As String = FormatBytes(fileSize)
 
                         Progress.ProgressBar1.Value = 0
                         Progress.ProgressBar1.Minimum = 0
-                        Dim Bytes2 As Integer = CInt(fileSize / 1000)
-                        Progress.ProgressBar1.Maximum = Bytes2
+                        Progress.ProgressBar1.Maximum = CInt(fileSize / 1000)
 
                         ' Show the progress dialog.
                         Progress.Show()
 
                         Dim dirout As String
                         dirout = Application.StartupPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
-                        Dim f As New FolderBrowserDialog
-                        f.ShowNewFolderButton = True
-                        f.Description = "Choose output location."
+                        Dim folderDialog As New FolderBrowserDialog
+                        folderDialog.ShowNewFolderButton = True
+                        folderDialog.Description = "Choose output location."
 
-                        If f.ShowDialog = DialogResult.OK Then
-                            dirout = f.SelectedPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
+                        If folderDialog.ShowDialog = DialogResult.OK Then
+                            dirout = folderDialog.SelectedPath & "\export_" & DateTime.Now.ToString.Replace(":", "_").Replace("/", "_") & "\"
                             Progress.destinationLabel.Text = "Destination: " & dirout
                         Else
                             foundResultsDb = False
@@ -339,7 +333,7 @@ Partial Public Class Form1
                         End If
 
                         Dim fileout As String = "results.db"
-                        Dim fileout2 As String = dirout & fileout
+                        Dim fileoutPath As String = dirout & fileout
 
                         params.device = device
                         params.item = item
@@ -349,29 +343,26 @@ Partial Public Class Form1
                         Dim t As Thread = New System.Threading.Thread(AddressOf DoWork)
                         t.Start(params)
 
-                        Dim byteSize2 As Long = 0
+                        Dim copiedBytes As Long = 0
                         Dim fileBytes As Long = CLng(fileSize)
                         ' A transfer that fails leaves the file short, so the wait also ends with the worker.
                         Dim workerDone As Boolean = False
 
-                        While fileBytes > byteSize2 And Not workerDone
+                        While fileBytes > copiedBytes And Not workerDone
                             ' Read before the size, so that a finished worker's file is measured whole.
                             workerDone = Not t.IsAlive
 
-                            Dim fileToInspect As String = fileout2
-
                             Dim file As System.IO.FileInfo
-                            file = New System.IO.FileInfo(fileToInspect)
-                            Dim fileexists As Boolean = file.Exists
+                            file = New System.IO.FileInfo(fileoutPath)
                             If file.Exists Then
-                                byteSize2 = file.Length
+                                copiedBytes = file.Length
                             End If
 
                             ' Increment the progress bar.
-                            Progress.Label1.Text = "Copied " & SetBytes(CStr(byteSize2)) & " of " & Bytes
+                            Progress.Label1.Text = "Copied " & FormatBytes(CStr(copiedBytes)) & " of " & totalSizeText
 
-                            If byteSize2 / 1000 >= Progress.ProgressBar1.Minimum And byteSize2 / 1000 <= Progress.ProgressBar1.Maximum Then
-                                Progress.ProgressBar1.Value = CInt(byteSize2 / 1000)
+                            If copiedBytes / 1000 >= Progress.ProgressBar1.Minimum And copiedBytes / 1000 <= Progress.ProgressBar1.Maximum Then
+                                Progress.ProgressBar1.Value = CInt(copiedBytes / 1000)
                             End If
 
 
@@ -379,7 +370,7 @@ Partial Public Class Form1
                             Progress.Label1.Refresh()
                         End While
                         ' Nothing is deleted from the instrument, or converted, after a short copy.
-                        If fileBytes > byteSize2 Then foundResultsDb = False
+                        If fileBytes > copiedBytes Then foundResultsDb = False
 
                         If DToolStripMenuItem.Checked And foundResultsDb Then
 
@@ -444,7 +435,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Public Shared Function SetBytes(ByVal Bytes As String) As String
+    Public Shared Function FormatBytes(ByVal Bytes As String) As String
 
         If Bytes >= 1073741824 Then
             Return Format((Bytes / 1024) / 1024 / 1024, "#0.00") & " GB"

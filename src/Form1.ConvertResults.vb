@@ -56,7 +56,6 @@ Partial Public Class Form1
         ' results_3.db collects results_4.db, results_5.db and so on until a number is missing.
         ' results_0.db, or a name without a number, is converted alone.
         If (strfilename.Contains("_") And currentInc > 0) Then
-            Dim multiNextName As String = ""
             Dim d As New DirectoryInfo(dirpath)
             Dim Files As FileInfo() = d.GetFiles("*.db")
 
@@ -65,9 +64,9 @@ Partial Public Class Form1
             ' a pass that adds nothing ends the loop. Every addition raises currentInc, so the
             ' loop always ends. Example: starting at 3 with a listing of 5, 4, the first pass
             ' takes 4 and the second takes 5.
-            Dim systemAdbNeedsMoreTimeToStart As Boolean = True
-            While systemAdbNeedsMoreTimeToStart
-                systemAdbNeedsMoreTimeToStart = False
+            Dim fileAdded As Boolean = True
+            While fileAdded
+                fileAdded = False
                 For Each file As FileInfo In Files
                     Console.WriteLine("File Name: {0}", file.Name)
                     Console.WriteLine("File Full Name: {0}", file.FullName)
@@ -105,7 +104,7 @@ Partial Public Class Form1
                             Console.WriteLine("resultDBlist adding: " + file.FullName)
                             resultDBlist.Add(file.FullName)
                             currentInc = nextcurrentInc
-                            systemAdbNeedsMoreTimeToStart = True
+                            fileAdded = True
                         Else
                             Console.WriteLine("not adding: " + file.Name)
                         End If
@@ -124,8 +123,6 @@ Partial Public Class Form1
         Dim destFileImagesPath As String = dirpath + "images" + Path.DirectorySeparatorChar
         System.IO.Directory.CreateDirectory(dirpath)
         System.IO.Directory.CreateDirectory(destFileImagesPath)
-
-        Dim haveOldContinuousWetting As Boolean = False
 
 
         Dim numberOfResults As Integer = 0
@@ -545,7 +542,7 @@ Partial Public Class Form1
 
                     ' Present and Absent rows go to results_peelply.csv and images_peelply\
                     ' instead of the regular outputs.
-                    Dim mHasPeelPlyPresentResult As Boolean = peelPlyMode.Contains("Absent") Or peelPlyMode.Contains("Present")
+                    Dim isPeelPlyResult As Boolean = peelPlyMode.Contains("Absent") Or peelPlyMode.Contains("Present")
 
                     Dim resultTimeString As String = SQLreader("timestamp")
 
@@ -766,12 +763,12 @@ Partial Public Class Form1
                     Dim idImageFile As String = "Null"
 
                     Dim imageRelDir As String = "images\"
-                    If mHasPeelPlyPresentResult Then
+                    If isPeelPlyResult Then
                         imageRelDir = "images_peelply\"
                     End If
 
                     Dim imageDestDir As String = destFileImagesPath
-                    If mHasPeelPlyPresentResult Then
+                    If isPeelPlyResult Then
                         imageDestDir = peelPlyImagesPath
                     End If
 
@@ -802,7 +799,7 @@ Partial Public Class Form1
 
                             ' For peel-ply rows this image is saved and labelled as the processed
                             ' image.
-                            If mHasPeelPlyPresentResult Then
+                            If isPeelPlyResult Then
                                 subtractImageFile = imageRelDir + imageTimeString.Replace(":", "_") + " processedimage.png"
                                 subtractimage2.Save(imageDestDir + imageTimeString.Replace(":", "_") + " processedimage.png", Imaging.ImageFormat.Png)
                             Else
@@ -885,7 +882,7 @@ Partial Public Class Form1
 
                     ' Only peel-ply rows carry an ID image. Any failure here skips it and leaves
                     ' the placeholder.
-                    If mHasPeelPlyPresentResult Then
+                    If isPeelPlyResult Then
                         Try
                             Dim peelPlyIDImage = SQLreader("peelPlyIDImage")
                             If Not peelPlyIDImage.GetType().Name.Contains("Null") Then
@@ -1091,17 +1088,17 @@ Partial Public Class Form1
 
                                 Console.WriteLine("searchingRow " & tentativeCSVrowNumberOfCurrentProduct)
 
-                                Dim SQLcommand3 = SQLconnect.CreateCommand()
+                                Dim nextRowCommand = SQLconnect.CreateCommand()
 
-                                SQLcommand3.CommandText = "SELECT * FROM table1 " & "LIMIT 1 OFFSET " & tentativeCSVrowNumberOfCurrentProduct
+                                nextRowCommand.CommandText = "SELECT * FROM table1 " & "LIMIT 1 OFFSET " & tentativeCSVrowNumberOfCurrentProduct
 
-                                Dim SQLreader3 As SQLiteDataReader = SQLcommand3.ExecuteReader()
+                                Dim nextRowReader As SQLiteDataReader = nextRowCommand.ExecuteReader()
 
-                                While (SQLreader3.Read())
+                                While (nextRowReader.Read())
 
                                     Dim nextCurrentMeasurementString As String = ""
                                     Try
-                                        nextCurrentMeasurementString = SQLreader3("batchCurrentMeasurement")
+                                        nextCurrentMeasurementString = nextRowReader("batchCurrentMeasurement")
                                     Catch ex As Exception
                                         Console.WriteLine("NextCurrentMeasurement exception")
                                         Console.WriteLine(ex.Message)
@@ -1135,8 +1132,8 @@ Partial Public Class Form1
                                 End If
 
 
-                                SQLcommand3.Dispose()
-                                SQLreader3.Close()
+                                nextRowCommand.Dispose()
+                                nextRowReader.Close()
                             End While
                         Catch ex As Exception
                             Console.WriteLine(ex.Message)
@@ -1159,17 +1156,17 @@ Partial Public Class Form1
 
                                 Console.WriteLine("searchingRow2 " & tentativeCSVrowNumberOfCurrentBatch)
 
-                                Dim SQLcommand3 = SQLconnect.CreateCommand()
+                                Dim nextRowCommand = SQLconnect.CreateCommand()
 
-                                SQLcommand3.CommandText = "SELECT * FROM table1 " & "LIMIT 1 OFFSET " & tentativeCSVrowNumberOfCurrentBatch
+                                nextRowCommand.CommandText = "SELECT * FROM table1 " & "LIMIT 1 OFFSET " & tentativeCSVrowNumberOfCurrentBatch
 
-                                Dim SQLreader3 As SQLiteDataReader = SQLcommand3.ExecuteReader()
+                                Dim nextRowReader As SQLiteDataReader = nextRowCommand.ExecuteReader()
 
-                                While (SQLreader3.Read())
+                                While (nextRowReader.Read())
 
                                     Dim nextCurrentProductString As String = ""
                                     Try
-                                        nextCurrentProductString = SQLreader3("batchCurrentProduct")
+                                        nextCurrentProductString = nextRowReader("batchCurrentProduct")
                                     Catch ex As Exception
                                         Console.WriteLine("NextCurrentProduct exception")
                                         Console.WriteLine(ex.Message)
@@ -1193,8 +1190,8 @@ Partial Public Class Form1
                                     currentProductNull = True
                                 End If
 
-                                SQLcommand3.Dispose()
-                                SQLreader3.Close()
+                                nextRowCommand.Dispose()
+                                nextRowReader.Close()
                             End While
                         Catch ex As Exception
                             Console.WriteLine(ex.Message)
@@ -1334,7 +1331,7 @@ Partial Public Class Form1
 
                     ' Peel-ply rows appear only in results_peelply.csv, not in results.csv,
                     ' reg_results.csv or the HTML table.
-                    If mHasPeelPlyPresentResult Then
+                    If isPeelPlyResult Then
                         Dim username As String = SQLreader("username")
                         Dim persistentNote As String = SQLreader("persistentNote")
                         persistentNote = persistentNote.Replace(",", ";")
@@ -1374,17 +1371,17 @@ Partial Public Class Form1
                             outCSVreg.WriteLine(SQLreader("username") & "," & dropNoteString & "," & Parse(SQLreader("ContactAngle")) & "," & SQLreader("profile").Replace(",", ";") & "," & SQLreader("minangle") & "," & SQLreader("maxangle") & "," & SQLreader("passorfail") & "," & SQLreader("acceptedorrejected") & "," & SQLreader("timestamp") & "," & SQLreader("dropnumber") & "," & SQLreader("cartridgeserial") & "," & wettingCurrentImageNumberString & "," & wettingDeltaString & "," & wettingPassFailString & "," & [type] & "," & warnLimit & "," & resultImageStr & subtractImageString & subtractAnalysisString & resultAnalysisString & dropImageString & substrateImageStringNoComma)
                         End If
 
-                        Dim vers As String = " "
+                        Dim imageAttributes As String = " "
 
 
                         ' When both markers are present the suffix is " Service LabView".
-                        Dim LoD As String = ""
+                        Dim modeSuffix As String = ""
                         If SQLreader("analysisOptions").ToString.Contains("LABVIEW") Then
-                            LoD = " LabView"
+                            modeSuffix = " LabView"
 
                         End If
                         If SQLreader("analysisOptions").ToString.Contains("SERVICE") Then
-                            LoD = " Service" + LoD
+                            modeSuffix = " Service" + modeSuffix
                         End If
                         outHtml.WriteLine("<tr>")
                         ' The row number is the running conversion count, which also counts Raw
@@ -1392,7 +1389,7 @@ Partial Public Class Form1
                         outHtml.WriteLine("<td>" & progressConvertedCount & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("dropnumber")) & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("cartridgeserial")) & "</td>")
-                        outHtml.WriteLine("<td>" & HtmlText(SQLreader("username")) & LoD & "</td>")
+                        outHtml.WriteLine("<td>" & HtmlText(SQLreader("username")) & modeSuffix & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("timestamp")) & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("pressure")) & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("ContactAngle")) & "</td>")
@@ -1401,13 +1398,13 @@ Partial Public Class Form1
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("passorfail")) & "</td>")
                         outHtml.WriteLine("<td>" & HtmlText(SQLreader("acceptedorrejected")) & "</td>")
 
-                        outHtml.WriteLine("<td><img " + vers + " src=""" + HtmlText(resultImageFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
+                        outHtml.WriteLine("<td><img " + imageAttributes + " src=""" + HtmlText(resultImageFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
 
 
-                        outHtml.WriteLine("<td><img " + vers + " src=""" + HtmlText(subtractImageFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
+                        outHtml.WriteLine("<td><img " + imageAttributes + " src=""" + HtmlText(subtractImageFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
 
-                        outHtml.WriteLine("<td><img " + vers + " src=""" + HtmlText(subtractAnalysisFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
-                        outHtml.WriteLine("<td><img " + vers + " src=""" + HtmlText(resultAnalysisFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
+                        outHtml.WriteLine("<td><img " + imageAttributes + " src=""" + HtmlText(subtractAnalysisFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
+                        outHtml.WriteLine("<td><img " + imageAttributes + " src=""" + HtmlText(resultAnalysisFile) + """ alt=""HTML5 Icon"" style=""width:64px;height:64px""> </td>")
                         outHtml.WriteLine("</tr>")
 
                     End If
@@ -1434,9 +1431,9 @@ Partial Public Class Form1
 
             ' Sort the List of names.
             outCSVpeelplyList.Sort()
-            For Each parta As String In outCSVpeelplyList
-                Console.WriteLine("{0} -> {1}", parta, outCSVpeelplyMEAS(parta))
-                outCSV_peelply.Write(outCSVpeelplyMEAS(parta))
+            For Each partNumber As String In outCSVpeelplyList
+                Console.WriteLine("{0} -> {1}", partNumber, outCSVpeelplyMEAS(partNumber))
+                outCSV_peelply.Write(outCSVpeelplyMEAS(partNumber))
             Next
 
             outCSV_peelply.Flush()
@@ -1451,11 +1448,11 @@ Partial Public Class Form1
             Dim outCSVBatchCompleted_out As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(outCSVBatchCompletedFile, False)
 
             Console.WriteLine("maxNumOfProducts " & maxNumOfProducts)
-            Dim colext As String = ""
+            Dim productColumnsHeader As String = ""
             ' Two products give ",productAvg1,productStdDev1,productAvg2,productStdDev2".
             If maxNumOfProducts > 0 Then
                 For a = 1 To maxNumOfProducts
-                    colext = colext & ",productAvg" & a & ",productStdDev" & a
+                    productColumnsHeader = productColumnsHeader & ",productAvg" & a & ",productStdDev" & a
                 Next
 
             End If
@@ -1475,7 +1472,7 @@ Partial Public Class Form1
                 "processNumberOfWettingFailures," +
                 "processNumberOfWettingFailuresAllowed," +
                 dataCSVColHead +
-                colext
+                productColumnsHeader
 
             outCSVBatchCompleted_out.WriteLine(header)
 

@@ -372,7 +372,7 @@ Partial Public Class Form1
                         ' Nothing is deleted from the instrument, or converted, after a short copy.
                         If fileBytes > copiedBytes Then foundResultsDb = False
 
-                        If DToolStripMenuItem.Checked And foundResultsDb Then
+                        If DeleteAfterPullToolStripMenuItem.Checked And foundResultsDb Then
 
                             params.device.DeleteFile(DirectCast(params.item, PortableDeviceFile))
 

@@ -42,7 +42,7 @@ Partial Class Form1
         Me.BasicToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.AdvancedADBToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.DeleteToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.DToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.DeleteAfterPullToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.ViewerToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HelpToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.BasicModeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -187,15 +187,15 @@ Partial Class Form1
         '
         'DeleteToolStripMenuItem
         '
-        Me.DeleteToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.DToolStripMenuItem})
+        Me.DeleteToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.DeleteAfterPullToolStripMenuItem})
         Me.DeleteToolStripMenuItem.Name = "DeleteToolStripMenuItem"
         resources.ApplyResources(Me.DeleteToolStripMenuItem, "DeleteToolStripMenuItem")
         '
-        'DToolStripMenuItem
+        'DeleteAfterPullToolStripMenuItem
         '
-        Me.DToolStripMenuItem.CheckOnClick = True
-        Me.DToolStripMenuItem.Name = "DToolStripMenuItem"
-        resources.ApplyResources(Me.DToolStripMenuItem, "DToolStripMenuItem")
+        Me.DeleteAfterPullToolStripMenuItem.CheckOnClick = True
+        Me.DeleteAfterPullToolStripMenuItem.Name = "DeleteAfterPullToolStripMenuItem"
+        resources.ApplyResources(Me.DeleteAfterPullToolStripMenuItem, "DeleteAfterPullToolStripMenuItem")
         '
         'ViewerToolStripMenuItem
         '
@@ -306,7 +306,7 @@ Partial Class Form1
     Friend WithEvents PullAndConvertButton As System.Windows.Forms.Button
     Friend WithEvents OpenOutputButton As System.Windows.Forms.Button
     Friend WithEvents DeleteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents DToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteAfterPullToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents downloadBetaButton As System.Windows.Forms.Button
     Friend WithEvents downloadInstallBetaButton As System.Windows.Forms.Button
     Friend WithEvents InstallDriverToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -61,8 +61,7 @@ Public Class Form4
         BackgroundWorker1.RunWorkerAsync()
 
 
-        Dim mycontrol As Control = sender
-        SoftResize(mycontrol)
+        SoftResize(sender)
 
     End Sub
 
@@ -149,18 +148,14 @@ Public Class Form4
     End Sub
 
     Public Sub SoftResize(ByVal myControl As Control)
-        Dim extraSpacing As Integer = 10
         ' Keeps Form4_SizeChanged from running the layout a second time.
         Me.resizeEnding = True
         Me.sizechange(myControl)
         resizeEnding = False
     End Sub
 
-    Private Sub Form4_Resize(sender As Object, e As EventArgs) Handles MyBase.ResizeEnd
-        Dim extraSpacing As Integer = 10
-        Dim mycontrol As Control = sender
-
-        SoftResize(mycontrol)
+    Private Sub Form4_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.ResizeEnd
+        SoftResize(sender)
 
 
     End Sub
@@ -189,7 +184,7 @@ Public Class Form4
         Button1.Top = PictureBox1.Top + extraSpacing * 2
         Button2.Top = Button1.Bottom + extraSpacing
     End Sub
-    Private Sub Form4_Resize_1(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub Form4_Resize(sender As Object, e As EventArgs) Handles Me.Resize
 
 
     End Sub
@@ -207,8 +202,7 @@ Public Class Form4
         If resizeEnding Then
             Exit Sub
         End If
-        Dim mycontrol As Control = sender
-        sizechange(mycontrol)
+        sizechange(sender)
 
     End Sub
 

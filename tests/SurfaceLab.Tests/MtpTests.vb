@@ -39,7 +39,7 @@ Public Class MtpTests
         Using program As New ProgramFolder(), answers As New DialogAnswers(target)
             IO.File.WriteAllText(Path.Combine(program.Storage, "results.db"), "results")
             Dim form As New SurfaceLab.Form1()
-            form.DToolStripMenuItem.Checked = True
+            form.DeleteAfterPullToolStripMenuItem.Checked = True
 
             Click(form, "MTPPullButton_Click")
 

@@ -209,7 +209,7 @@ Partial Public Class Form1
                     foundMultiDB = True
                     fileList.Add(item)
                     totalSize += DirectCast(item, PortableDeviceFile).size
-                    Console.WriteLine("new totalSize: " & CStr(totalSize))
+                    Console.WriteLine("new totalSize: " & totalSize)
                 End If
 
             End If
